@@ -210,7 +210,7 @@ static void *exchange(void *argument)
 {
     request *r = argument;
     netsnmp_pdu *response = NULL;
-    int id = r->pdu->reqid, closed;
+    int id = r->pdu->reqid, closed, error;
     void *peer = snmp_sess_open(&r->peer);
     int status = peer ? snmp_sess_synch_response(peer, r->pdu, &response) : STAT_ERROR;
     message *m = calloc(1, sizeof *m), **end;
@@ -219,8 +219,8 @@ static void *exchange(void *argument)
     m->src = r->dst;
     m->dst = r->src;
     m->context = r->context;
-    m->error = status == STAT_SUCCESS ? 0 : status == STAT_TIMEOUT ? TL_TIMEOUT : TL_OTHER;
-    if (!m->error)
+    m->error = error = status == STAT_SUCCESS ? 0 : status == STAT_TIMEOUT ? TL_TIMEOUT : TL_OTHER;
+    if (!error)
         m->pdu = add(PDU, response);
     pthread_mutex_lock(&lock);
     if (!(closed = r->s->closed)) {
@@ -230,7 +230,9 @@ static void *exchange(void *argument)
     }
     pthread_mutex_unlock(&lock);
     if (!closed)
-        r->s->fn(r->session, 0, 0, m->error ? id : 0, m->error, r->s->data);
+        r->s->fn(r->session, 0, 0, error ? id : 0, error, r->s->data);
+    else
+        free(m);
     free(r);
     return NULL;
 }
