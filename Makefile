@@ -11,7 +11,7 @@ deps:
 stubs/wsnmp32/libwsnmp32.so: stubs/wsnmp32/wsnmp32.c
 	gcc -shared -fPIC -Wall -o $@ $< -lnetsnmp
 
-# Debian's snmpd on udp 127.0.0.1:161, with the project's config only.
+# Stops any running snmpd, then starts Debian's snmpd on udp 127.0.0.1:161 with the project's config only.
 agent:
 	pkill -x snmpd && sleep 1; snmpd -C -c stubs/snmpd.conf
 
