@@ -56,6 +56,12 @@ Public Class VBDNFW2SNMP
             Application.DoEvents()
             Me.RichTextBox1.Clear()
 
+            ' A session left open by an earlier Get is closed, and its startup cleaned up, first.
+            If gHSNMP_SESSION.ToInt32 <> 0 Then
+                SNMPAPI.SnmpClose(gHSNMP_SESSION)
+                SNMPAPI.SnmpCleanup()
+            End If
+
             lRet = SNMPAPI.SnmpStartup(lpHSNMP_SESSION, lpHSNMP_ENTITY, lpHSNMP_CONTEXT, lpHSNMP_PDU, lpHSNMP_VBL)
             If lRet = 1 Then
                 lRet = SNMPAPI.SnmpSetTranslateMode(0)
@@ -75,7 +81,7 @@ Public Class VBDNFW2SNMP
                 ' No window handle is passed, so notifications come through the delegate rather
                 ' than a window message.
                 gHSNMP_SESSION = SNMPAPI.SnmpCreateSession(IntPtr.Zero, 0, gSNMPAPI_CALLBACK_DELEGATE, 0)
-                If lRet = 0 Then
+                If gHSNMP_SESSION.ToInt32 = 0 Then
                     lRet = SNMPAPI.SnmpGetLastError(IntPtr.Zero)
                     Me.RichTextBox1.AppendText("SNMP error description:" & gSNMPAPI.SnmpApiErrorDescriptions(lRet) & vbCrLf)
                 End If
@@ -92,7 +98,7 @@ Public Class VBDNFW2SNMP
                 lRet = SNMPAPI.SnmpSetTranslateMode(lOperation)
                 If lRet = 1 Then
                     gHSNMP_ENTITY = SNMPAPI.SnmpStrToEntity(gHSNMP_SESSION, gLocalAddr)
-                    If gHSNMP_ENTITY.ToInt32 = 1 Then
+                    If gHSNMP_ENTITY.ToInt32 <> 0 Then
                         Exit For
                     End If
                 End If
@@ -112,7 +118,7 @@ Public Class VBDNFW2SNMP
                 lRet = SNMPAPI.SnmpSetTranslateMode(lOperation)
                 If lRet = 1 Then
                     gHSNMP_ENTITY = SNMPAPI.SnmpStrToEntity(gHSNMP_SESSION, gRemoteAddr)
-                    If gHSNMP_ENTITY.ToInt32 = 1 Then
+                    If gHSNMP_ENTITY.ToInt32 <> 0 Then
                         Exit For
                     End If
                 End If
@@ -138,11 +144,12 @@ Public Class VBDNFW2SNMP
                 lRet = SNMPAPI.SnmpSetTranslateMode(lOperation)
                 If lRet = 1 Then
                     gHSNMP_CONTEXT = SNMPAPI.SnmpStrToContext(gHSNMP_SESSION, lOctets)
-                    If gHSNMP_CONTEXT.ToInt32 = 1 Then
+                    If gHSNMP_CONTEXT.ToInt32 <> 0 Then
                         Exit For
                     End If
                 End If
             Next
+            Marshal.FreeHGlobal(lOctets.ptr)
             If lRet = 0 Then
                 lRet = SNMPAPI.SnmpGetLastError(IntPtr.Zero)
                 Me.RichTextBox1.AppendText("SNMP error description:" & gSNMPAPI.SnmpApiErrorDescriptions(lRet) & vbCrLf)
@@ -157,13 +164,13 @@ Public Class VBDNFW2SNMP
             End If
 
             gHSNMP_VBL = SNMPAPI.SnmpCreateVbl(gHSNMP_SESSION, lOID, lValue)
-            If lRet = 0 Then
+            If gHSNMP_VBL.ToInt32 = 0 Then
                 lRet = SNMPAPI.SnmpGetLastError(IntPtr.Zero)
                 Me.RichTextBox1.AppendText("SNMP error description:" & gSNMPAPI.SnmpApiErrorDescriptions(lRet) & vbCrLf)
             End If
 
             gHSNMP_PDU = SNMPAPI.SnmpCreatePdu(gHSNMP_SESSION, 160, 0, 0, 0, gHSNMP_VBL)
-            If lRet = 0 Then
+            If gHSNMP_PDU.ToInt32 = 0 Then
                 lRet = SNMPAPI.SnmpGetLastError(IntPtr.Zero)
                 Me.RichTextBox1.AppendText("SNMP error description:" & gSNMPAPI.SnmpApiErrorDescriptions(lRet) & vbCrLf)
             End If
@@ -199,6 +206,7 @@ Public Class VBDNFW2SNMP
         Dim lOctets As SNMPAPI.smiOCTETS
         Dim lRet As Integer
         Dim lRetStr As String
+        Dim lHSNMP_CONTEXT As IntPtr
 
         Try
             lOID = New SNMPAPI.smiOID
@@ -209,6 +217,7 @@ Public Class VBDNFW2SNMP
             If lRet = 0 Then
                 lRet = SNMPAPI.SnmpGetLastError(IntPtr.Zero)
                 AddInfo("SNMP error description:" & gSNMPAPI.SnmpApiErrorDescriptions(lRet))
+                Exit Function
             End If
 
             lRet = SNMPAPI.SnmpGetPduData(gHSNMP_PDU, lPduType, lRequestID, lErrorIndex, lErrorStatus, gHSNMP_VBL)
@@ -241,10 +250,10 @@ Public Class VBDNFW2SNMP
                     lOctets = New SNMPAPI.smiOCTETS
                     lOctets.len = lValue.valueA
                     lOctets.ptr = lValue.valueB
-                    gHSNMP_CONTEXT = SNMPAPI.SnmpStrToContext(gHSNMP_SESSION, lOctets)
-                    If gHSNMP_CONTEXT.ToInt32 = 0 Then
+                    lHSNMP_CONTEXT = SNMPAPI.SnmpStrToContext(gHSNMP_SESSION, lOctets)
+                    If lHSNMP_CONTEXT.ToInt32 = 0 Then
                         lRet = SNMPAPI.SnmpGetLastError(IntPtr.Zero)
-                        Me.RichTextBox1.AppendText("SNMP error description:" & gSNMPAPI.SnmpApiErrorDescriptions(lRet))
+                        AddInfo("SNMP error description:" & gSNMPAPI.SnmpApiErrorDescriptions(lRet))
                     End If
 
                     ' Reads exactly valueA bytes, so no terminator is needed, e.g. a 5-byte value
@@ -323,9 +332,9 @@ Public Class VBDNFW2SNMP
 
         Catch ex As Exception
             Me.RichTextBox1.AppendText(vbCrLf)
-            Me.RichTextBox1.AppendText("Err.Description:" & vbCrLf)
-            Me.RichTextBox1.AppendText("Err.LastDllError:" & vbCrLf)
-            Me.RichTextBox1.AppendText("Err.Number:" & vbCrLf)
+            Me.RichTextBox1.AppendText("Err.Description:" & Err.Description & vbCrLf)
+            Me.RichTextBox1.AppendText("Err.LastDllError:" & Err.LastDllError & vbCrLf)
+            Me.RichTextBox1.AppendText("Err.Number:" & Err.Number & vbCrLf)
             Me.RichTextBox1.AppendText(vbCrLf)
         End Try
     End Sub
