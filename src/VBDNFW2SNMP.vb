@@ -37,11 +37,11 @@ Public Class VBDNFW2SNMP
     End Sub
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
 
-        Dim lpHSNMP_SESSION As Integer
-        Dim lpHSNMP_ENTITY As Integer
-        Dim lpHSNMP_CONTEXT As Integer
-        Dim lpHSNMP_PDU As Integer
-        Dim lpHSNMP_VBL As Integer
+        Dim lMajorVersion As Integer
+        Dim lMinorVersion As Integer
+        Dim lLevel As Integer
+        Dim lTranslateMode As Integer
+        Dim lRetransmitMode As Integer
 
         Dim lRet As Integer
 
@@ -62,7 +62,7 @@ Public Class VBDNFW2SNMP
                 SNMPAPI.SnmpCleanup()
             End If
 
-            lRet = SNMPAPI.SnmpStartup(lpHSNMP_SESSION, lpHSNMP_ENTITY, lpHSNMP_CONTEXT, lpHSNMP_PDU, lpHSNMP_VBL)
+            lRet = SNMPAPI.SnmpStartup(lMajorVersion, lMinorVersion, lLevel, lTranslateMode, lRetransmitMode)
             If lRet = 1 Then
                 lRet = SNMPAPI.SnmpSetTranslateMode(0)
                 If lRet = 0 Then
