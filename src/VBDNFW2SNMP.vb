@@ -220,7 +220,7 @@ Public Class VBDNFW2SNMP
                 Exit Function
             End If
 
-            lRet = SNMPAPI.SnmpGetPduData(gHSNMP_PDU, lPduType, lRequestID, lErrorIndex, lErrorStatus, gHSNMP_VBL)
+            lRet = SNMPAPI.SnmpGetPduData(gHSNMP_PDU, lPduType, lRequestID, lErrorStatus, lErrorIndex, gHSNMP_VBL)
             If lRet = 0 Then
                 lRet = SNMPAPI.SnmpGetLastError(IntPtr.Zero)
                 AddInfo("SNMP error description:" & gSNMPAPI.SnmpApiErrorDescriptions(lRet))
