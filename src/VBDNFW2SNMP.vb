@@ -205,7 +205,6 @@ Public Class VBDNFW2SNMP
         Dim lValue As SNMPAPI.smiVALUE
         Dim lOctets As SNMPAPI.smiOCTETS
         Dim lRet As Integer
-        Dim lRetStr As String
         Dim lHSNMP_CONTEXT As IntPtr
 
         Try
@@ -258,8 +257,7 @@ Public Class VBDNFW2SNMP
 
                     ' Reads exactly valueA bytes, so no terminator is needed, e.g. a 5-byte value
                     ' gives 5 characters.
-                    lRetStr = Marshal.PtrToStringAnsi(lValue.valueB, lValue.valueA)
-                    AddInfo(lRetStr)
+                    AddInfo(Marshal.PtrToStringAnsi(lValue.valueB, lValue.valueA))
 
                 Case 5
 
